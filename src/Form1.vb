@@ -1,7 +1,7 @@
 Public Class Form1
     Public Shared ApmUpdateLocation As String = "http://www.apm-updates.example/apm/Downloads/"
     Public Shared CommonPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-    Public Shared StartupPath As String = System.Windows.Forms.Application.StartupPath.ToString
+    Public Shared StartupPath As String = System.Windows.Forms.Application.StartupPath
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim Folder As String
         'Ensure  directory exists
